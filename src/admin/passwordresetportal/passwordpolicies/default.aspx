@@ -1,4 +1,4 @@
-<%@ Page Language="vb" AutoEventWireup="false" CodeFile="default.aspx.vb" Inherits="admin_passwordresetportal_passwordpolicies_default" ViewStateEncryptionMode="Always" %>
+<%@ Page Language="vb" AutoEventWireup="false" CodeBehind="default.aspx.vb" Inherits="admin_passwordresetportal_passwordpolicies_default" ViewStateEncryptionMode="Always" %>
 
 
 <!DOCTYPE html>
