@@ -80,16 +80,14 @@ Public Class admin_passwordresetportal_passwordpolicies_default
         GridActionsComboBox.SelectedValue = "Grid Layout Actions..."
 
         Dim runJavaScript As String = "displayPopupMessage('Grid Settings Successfully Saved.');"
-        ScriptManager.RegisterStartupScript(Me, Me.GetType(), "runJavaScript", runJavaScript.ToString, True)
+        ScriptManager.RegisterStartupScript(Me, Me.GetType(), "runJavaScript", runJavaScript, True)
     End Sub
 
 
     Protected Sub RadMenu1_ItemClick(ByVal sender As Object, ByVal e As Telerik.Web.UI.RadMenuEventArgs)
-        Dim values As String = e.Item.Value.ToString()
-
         ' Index 0 is the policy ID and index 1 the policy name, in the order ItemDataBound joined
         ' them with the same "¿" separator.
-        Dim PasswordPolicyID As String() = values.Split("¿"c)
+        Dim PasswordPolicyID As String() = e.Item.Value.Split("¿"c)
         Dim Action As String = e.Item.Text
 
         Select Case Action
@@ -125,11 +123,11 @@ Public Class admin_passwordresetportal_passwordpolicies_default
 
             ' The policy with ID 1 never gets an enabled Delete item.
             If PasswordPolicyID = "1" Then
-                DirectCast(menu.FindItemByText("Delete Policy"), Telerik.Web.UI.ControlItem).Enabled = False
+                menu.FindItemByText("Delete Policy").Enabled = False
             End If
 
             If Session("PassiveNode") = True Then
-                DirectCast(menu.FindItemByText("Delete Policy"), Telerik.Web.UI.ControlItem).Enabled = False
+                menu.FindItemByText("Delete Policy").Enabled = False
             End If
         End If
     End Sub
@@ -143,20 +141,19 @@ Public Class admin_passwordresetportal_passwordpolicies_default
             ' the client.
             If Session("PassiveNode") = False Then
                 Dim s As String
-                Dim iIndex As Integer = e.DraggedItems(0).ItemIndex
                 ' A dragged index higher than the destination means the row moves up. For example,
                 ' dragging row 4 onto row 1 calls ReorderPasswordPolicyUp with "4", "1" and the
                 ' dragged policy's ID.
-                If CInt(iIndex.ToString()) > CInt(e.DestDataItem.ItemIndex.ToString()) Then
-                    PasswordResetPortal.PasswordPolicy.ReorderPasswordPolicyUp(e.DraggedItems(0).ItemIndex.ToString(), e.DestDataItem.ItemIndex.ToString(), DirectCast(e.DraggedItems(0), Telerik.Web.UI.GridEditableItem).GetDataKeyValue("PasswordPolicyID"))
+                If e.DraggedItems(0).ItemIndex > e.DestDataItem.ItemIndex Then
+                    PasswordResetPortal.PasswordPolicy.ReorderPasswordPolicyUp(e.DraggedItems(0).ItemIndex.ToString(), e.DestDataItem.ItemIndex.ToString(), e.DraggedItems(0).GetDataKeyValue("PasswordPolicyID"))
                 Else
-                    PasswordResetPortal.PasswordPolicy.ReorderPasswordPolicyDown(e.DraggedItems(0).ItemIndex.ToString(), e.DestDataItem.ItemIndex.ToString(), DirectCast(e.DraggedItems(0), Telerik.Web.UI.GridEditableItem).GetDataKeyValue("PasswordPolicyID"))
+                    PasswordResetPortal.PasswordPolicy.ReorderPasswordPolicyDown(e.DraggedItems(0).ItemIndex.ToString(), e.DestDataItem.ItemIndex.ToString(), e.DraggedItems(0).GetDataKeyValue("PasswordPolicyID"))
                 End If
 
                 RadGrid1.Rebind()
 
                 s = "displayPopupMessage('Password Policy Successfully Reordered.');"
-                ScriptManager.RegisterStartupScript(Me, Me.GetType(), "runJavaScript", s.ToString(), True)
+                ScriptManager.RegisterStartupScript(Me, Me.GetType(), "runJavaScript", s, True)
             End If
         End If
     End Sub
