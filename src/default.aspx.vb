@@ -87,17 +87,17 @@ Public Class admin_passwordresetportal_passwordpolicies_default
     Protected Sub RadMenu1_ItemClick(ByVal sender As Object, ByVal e As Telerik.Web.UI.RadMenuEventArgs)
         ' Index 0 is the policy ID and index 1 the policy name, in the order ItemDataBound joined
         ' them with the same "¿" separator.
-        Dim PasswordPolicyID As String() = e.Item.Value.Split("¿"c)
+        Dim ItemValues As String() = e.Item.Value.Split("¿"c)
         Dim Action As String = e.Item.Text
 
         Select Case Action
             Case "Delete Policy"
-                PasswordResetPortal.PasswordPolicy.DeletePasswordPolicy(PasswordPolicyID(0))
+                PasswordResetPortal.PasswordPolicy.DeletePasswordPolicy(ItemValues(0))
                 RadGrid1.Rebind()
 
             Case "Apply Policy to Users"
                 ' The name is URL-encoded because it is free text placed in the query string.
-                Dim permissionsUrl As String = "permissions.aspx?PasswordPolicyID=" & PasswordPolicyID(0) & "&policyname=" & HttpContext.Current.Server.UrlEncode(PasswordPolicyID(1))
+                Dim permissionsUrl As String = "permissions.aspx?PasswordPolicyID=" & ItemValues(0) & "&policyname=" & HttpContext.Current.Server.UrlEncode(ItemValues(1))
                 Response.Redirect(permissionsUrl)
         End Select
     End Sub
@@ -140,7 +140,7 @@ Public Class admin_passwordresetportal_passwordpolicies_default
             ' Reordering is refused on a passive node even though the drag itself still happens on
             ' the client.
             If Session("PassiveNode") = False Then
-                Dim s As String
+                Dim runJavaScript As String
                 ' A dragged index higher than the destination means the row moves up. For example,
                 ' dragging row 4 onto row 1 calls ReorderPasswordPolicyUp with "4", "1" and the
                 ' dragged policy's ID.
@@ -152,8 +152,8 @@ Public Class admin_passwordresetportal_passwordpolicies_default
 
                 RadGrid1.Rebind()
 
-                s = "displayPopupMessage('Password Policy Successfully Reordered.');"
-                ScriptManager.RegisterStartupScript(Me, Me.GetType(), "runJavaScript", s, True)
+                runJavaScript = "displayPopupMessage('Password Policy Successfully Reordered.');"
+                ScriptManager.RegisterStartupScript(Me, Me.GetType(), "runJavaScript", runJavaScript, True)
             End If
         End If
     End Sub
